@@ -72,7 +72,8 @@ Public Class TubeLayoutDataEditor
         mScroller.MaxWidth = LabelWidth + MaxVisibleCols * ColumnWidth
         mTable.ColumnDefinitions.Add(New ColumnDefinition With {.Width = New GridLength(LabelWidth)})
         mTable.RowDefinitions.Add(New RowDefinition())
-        Dim unitText As String = " (" & Units().GetUomString(Units().DefaultUOM(mApp.UomSet - 1)) & ")"
+        Dim units As IATVUOMCls = LengthUnits()
+        Dim unitText As String = " (" & units.GetUomString(units.DefaultUOM(mApp.UomSet - 1)) & ")"
         For Each value As PartValue In PartValue.All(parts.Part(1))
             mTable.RowDefinitions.Add(New RowDefinition())
             Place(New TextBlock With {.Text = value.Name & If(value.IsLength, unitText, "")}, mTable.RowDefinitions.Count - 1, 0)
@@ -102,15 +103,16 @@ Public Class TubeLayoutDataEditor
         mTable.Children.Add(element)
     End Sub
 
-    Private Function Units() As IATVUOMCls
+    Private Function LengthUnits() As IATVUOMCls
         Return mApp.ATVService.GetUom("LengthShort")
     End Function
 
     ''' <summary>A length from the model's unit into the unit the user works in, or back.</summary>
     Private Function ConvertLength(length As Double, toShownUnit As Boolean) As Double
-        Dim kept As Integer = Units().DefaultUOM(9)
-        Dim shown As Integer = Units().DefaultUOM(mApp.UomSet - 1)
-        Return If(toShownUnit, Units().ConvertUnit(length, kept, shown), Units().ConvertUnit(length, shown, kept))
+        Dim units As IATVUOMCls = LengthUnits()
+        Dim kept As Integer = units.DefaultUOM(9)
+        Dim shown As Integer = units.DefaultUOM(mApp.UomSet - 1)
+        Return If(toShownUnit, units.ConvertUnit(length, kept, shown), units.ConvertUnit(length, shown, kept))
     End Function
 
     Private Function ShownText(value As PartValue) As String

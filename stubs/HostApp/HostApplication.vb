@@ -87,7 +87,7 @@ Public Class HostApplication
     End Property
 
     Public Function GetScalar(name As String) As IATVScalar Implements IATVApp.GetScalar
-        Return Find(mScalars, name)
+        Return Scalars(name)
     End Function
 
     ''' <summary>Does nothing: the host's checks of the input are not rebuilt.</summary>
