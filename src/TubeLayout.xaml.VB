@@ -467,11 +467,11 @@ Public Class TubeLayout
 
             .TLGeometryData.Clear()
 
-            .TLGeometryData.AddDatum(SetTLGeometryDatum(False, "Heading", 0))
             .TLGeometryData.AddDatum(SetTLGeometryDatum(False, "Heading", 1))
             .TLGeometryData.AddDatum(SetTLGeometryDatum(False, "Heading", 2))
             .TLGeometryData.AddDatum(SetTLGeometryDatum(False, "Heading", 3))
             .TLGeometryData.AddDatum(SetTLGeometryDatum(False, "Heading", 4))
+            .TLGeometryData.AddDatum(SetTLGeometryDatum(False, "Heading", 5))
             If mApp.Name = "Teams" Then
                 .TLGeometryData.AddDatum(SetTLGeometryDatum(False, "DesCode", , , , True))
             Else
