@@ -49,6 +49,7 @@ Public Class STDrawings
     Private ReadOnly mFrame As New Border With {.BorderBrush = Brushes.Black, .Background = Brushes.White}
     Private ReadOnly mScale As New ScaleTransform()
     Private mExcelEnabled As Boolean
+    Private mTubeLayoutDataChanged As Boolean
 
     Public Sub New()
         Diagram.LayoutTransform = mScale
@@ -67,11 +68,21 @@ Public Class STDrawings
     Public Property DrawEndViewsOnly As Boolean
     Public Property DisplayGeometryTable As Boolean = True
     Public Property DisplayDesignSpecBlock As Boolean = True
-    Public Property TubeLayoutDataChanged As Boolean
     Public Property DataSource As New SPDataset()
     Public Property DBSys2Exchanger As Exchanger
     Public Property DisplayType As eSPDisplayType
     Public ReadOnly Property Diagram As New DiagramSurface()
+
+    ''' <summary>Set True by the control when the exchanger changed under the drawing: raises Change, as AddPart and DeletePart do.</summary>
+    Public Property TubeLayoutDataChanged As Boolean
+        Get
+            Return mTubeLayoutDataChanged
+        End Get
+        Set(value As Boolean)
+            mTubeLayoutDataChanged = value
+            If value Then RaiseEvent Change(Me, EventArgs.Empty)
+        End Set
+    End Property
 
     Public ReadOnly Property TubeCount As Short
         Get
@@ -122,7 +133,7 @@ Public Class STDrawings
         End If
         If DisplayGeometryTable Then
             For Each datum As TLGeoTableDatum In DataSource.TLGeometryData
-                AddLine(datum.Description & ": " & datum.DatumValue)
+                AddLine(datum.Description & ": " & ShownValue(datum))
             Next
         End If
         If DBSys2Exchanger IsNot Nothing Then
@@ -134,6 +145,14 @@ Public Class STDrawings
             Next
         End If
         Return 0
+    End Function
+
+    ''' <summary>A datum's value as drawn: one the control marks IsUnitConversionNeeded is a length in metres, drawn in the
+    ''' drawing's unit (ExchangerUnits "2": mm, else inches).</summary>
+    Private Function ShownValue(datum As TLGeoTableDatum) As String
+        Dim metres As Double
+        If Not datum.IsUnitConversionNeeded OrElse Not Double.TryParse(datum.DatumValue, metres) Then Return datum.DatumValue
+        Return (metres / If(DataSource.ExchangerUnits = "2", 0.001, 0.0254)).ToString("G10")
     End Function
 
     Private Function AddLine(text As String) As TextBlock
