@@ -543,7 +543,7 @@ Public Class TubeLayout
             End If
 
             If objTLDatum.DatumValue = "" Then
-                objTLDatum = SetTLGeometryDatum(True, "", , "Tube Length", CF(mExchanger.Tube_Layout.tube_length, mExchanger.units_measure, "Length"))
+                objTLDatum = SetTLGeometryDatum(True, "", , "Tube Length", CF(CF(mExchanger.Tube_Layout.tube_length, mExchanger.units_measure, "Length"), mApp.UomSet, "Length", True))
             End If
             With objTLData.Component("Tube Bundle:Tubes")
                 .ComponentName = "Tube Bundle:Tubes"
@@ -610,7 +610,7 @@ Public Class TubeLayout
             If mApp.Name = "Tasc" Then
                 objTLDatum = SetTLGeometryDatum(False, "SealStripNum")
             Else
-                iBhTotal = mApp.Objects.Item(Me.m_ObjectName).Value.GetProperty("DBS2Exchanger").TubeBundle.SStripPeripheral.Count / 2
+                iBhTotal = mApp.Objects.Item(Me.m_ObjectName).Value.GetProperty("DBS2Exchanger").TubeBundle.SStripPeripheral.Count \ 2
                 objTLDatum = SetTLGeometryDatum(True, "", , mApp.ATVService.GetCaption("Tasc", "SealStripNum", mApp.ATVService.Language, True), iBhTotal)
             End If
 
@@ -714,6 +714,7 @@ Public Class TubeLayout
     Private Function GetOuterBaffleCut(ByVal baffles As Object, ByVal baffleTypeDatum As ATVSTDrawings.TLGeoTableDatum) As String
         Dim returnValue As String = String.Empty
         Dim outerCutArea As Double
+        If baffles.Count = 0 Then Return returnValue
 
         If baffleTypeDatum.DatumValue = "Double segmental" Then
 
@@ -1610,7 +1611,7 @@ Public Class TubeLayout
     Private Sub UserControl_ReadProperties(ByRef PropBag As Object)
         m_DrawingName = PropBag.ReadProperty("DrawingName", "")
         m_ObjectName = PropBag.ReadProperty("ObjectName", "")
-        m_Editable = PropBag.ReadProperty("Editable_Renamed", True)
+        m_Editable = PropBag.ReadProperty("Editable", True)
     End Sub
 
     Private Function TubeLayoutData(ByRef NewCategory As ATVSTDrawings.STDrawings.TubeLayoutCategory, Optional ByRef OldCategory As ATVSTDrawings.STDrawings.TubeLayoutCategory = -1) As Integer
@@ -1937,7 +1938,7 @@ Public Class TubeLayout
     End Function
 
     Private Function GetComboBoxItemText(ByVal index As Integer) As String
-        If index > cmbCategories.Items.Count - 1 Then
+        If index < 0 OrElse index > cmbCategories.Items.Count - 1 Then
             Return String.Empty
         End If
 
@@ -2032,6 +2033,6 @@ Public Class TubeLayout
         RemoveHandler STDrawings1.Change, AddressOf STDrawings1_Change
         RemoveHandler STDrawings1.MouseRightButtonDown, AddressOf STDrawings1_MouseRightButtonDown
         RemoveHandler STDrawings1.ShellZoomChanged, AddressOf ATVTubeLayoutDrawing_ShellZoomChanged
-        RemoveHandler mApp.RunStarted, AddressOf mApp_RunStarted
+        If mApp IsNot Nothing Then RemoveHandler mApp.RunStarted, AddressOf mApp_RunStarted
     End Sub
 End Class
