@@ -74,7 +74,7 @@ Public Class LengthUnits
     End Function
 End Class
 
-''' <summary>A scalar of the case: a length is kept in metres and shown in the unit set's unit.</summary>
+''' <summary>A scalar of the case: a length is kept in metres and shown in the unit set's unit; it may be empty.</summary>
 Public Class HostScalar
     Implements IATVScalar
 
@@ -107,7 +107,7 @@ Public Class HostScalar
 
     Public ReadOnly Property szValue As String Implements IATVScalar.szValue
         Get
-            If Uom Is Nothing Then Return mValue
+            If Uom Is Nothing OrElse mValue = "" Then Return mValue
             Return Value(Uom.GetUomString(Uom.DefaultUOM(mApp.UomSet - 1))).ToString()
         End Get
     End Property
@@ -124,7 +124,7 @@ Public Class HostScalar
     End Property
 End Class
 
-''' <summary>An array of the case, 1-based.</summary>
+''' <summary>An array of the case, 1-based; empty past its last value.</summary>
 Public Class HostArray
     Implements IATVArray
 
@@ -141,7 +141,7 @@ Public Class HostArray
 
     Public ReadOnly Property szValues(index As Integer) As String Implements IATVArray.szValues
         Get
-            Return mValues(index)
+            Return If(index < mValues.Count, mValues(index), "")
         End Get
     End Property
 
