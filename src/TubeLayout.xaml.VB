@@ -317,7 +317,7 @@ Public Class TubeLayout
     End Sub
 #End Region
 
-    Private Function TubeLayout_Renamed() As Integer
+    Private Function DisplayTubeLayout() As Integer
         Dim lBack As Integer
         With STDrawings1
 
@@ -356,7 +356,7 @@ Public Class TubeLayout
             mApp.Scalars("TubeNumInLayout").Value("") = STDrawings1.TubeCount
         End If
 
-        TubeLayout_Renamed = lBack
+        DisplayTubeLayout = lBack
 
     End Function
 
@@ -418,7 +418,7 @@ Public Class TubeLayout
                     End If
 
 
-                    TubeLayout_Renamed()
+                    DisplayTubeLayout()
 
                 End If
         End Select
@@ -1478,7 +1478,7 @@ Public Class TubeLayout
         Next
 
 
-        TubeLayout_Renamed()
+        DisplayTubeLayout()
 
     End Sub
 
@@ -1527,7 +1527,7 @@ Public Class TubeLayout
         With objTLData.ComponentType(vCategory, iIndex)
             .Highlight = eventArgs.Hightlight
         End With
-        TubeLayout_Renamed()
+        DisplayTubeLayout()
 
     End Sub
 
