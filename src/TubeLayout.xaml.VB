@@ -623,9 +623,9 @@ Public Class TubeLayout
             If objTLDatum.Description <> "" Then .TLGeometryData.AddDatum(objTLDatum)
 
             If mApp.Name = "Teams" Then
-                Dim outerCutAeaDistFromCenter As String = GetOuterBaffleCut(mApp.Objects.Item(Me.m_ObjectName).Value.GetProperty("DBS2Exchanger").TubeBundle.BaffleSupportPlate, vBafType)
+                Dim outerCutAreaDistFromCenter As String = GetOuterBaffleCut(mApp.Objects.Item(Me.m_ObjectName).Value.GetProperty("DBS2Exchanger").TubeBundle.BaffleSupportPlate, vBafType)
                 Dim caption As String = mApp.ATVService.GetCaption("Tasc", "BafCutDistFromCenter", mApp.ATVService.Language, True)
-                objTLDatum = SetTLGeometryDatum(True, "", , caption, outerCutAeaDistFromCenter)
+                objTLDatum = SetTLGeometryDatum(True, "", , caption, outerCutAreaDistFromCenter)
                 If objTLDatum.DatumValue <> "" Then .TLGeometryData.AddDatum(objTLDatum)
             Else
                 '' this code will be run in Tasc case, use OLD baf cut area distance from center
@@ -740,13 +740,13 @@ Public Class TubeLayout
     ''' <param name="vName">Is used as name for mApp.ResultScalars or mApp.Scalars.
     ''' if no entry is available in this two list is this name is used to get an array from 
     ''' mApp.ResultArrays or mApp.Arrays.</param>
-    ''' <param name="arrIindex">Only used as Arrays index when vName is an array.</param>
+    ''' <param name="arrIndex">Only used as Arrays index when vName is an array.</param>
     ''' <param name="description">Is used as datum description if set.</param>
     ''' <param name="value">Is used as datum value if set. Only taken over if useBEXStructure
     '''     is set to true. in this case, else description and value are ignored.</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Function SetTLGeometryDatum(ByRef useBEXStructure As Boolean, ByRef vName As String, Optional ByRef arrIindex As Short = 0, Optional ByRef description As String = "", Optional ByRef value As String = "",
+    Private Function SetTLGeometryDatum(ByRef useBEXStructure As Boolean, ByRef vName As String, Optional ByRef arrIndex As Short = 0, Optional ByRef description As String = "", Optional ByRef value As String = "",
                                         Optional ByRef list As Boolean = False, Optional ByRef listName As String = "") As ATVSTDrawings.TLGeoTableDatum
         Dim aStr As String
         Dim i As Short
@@ -788,13 +788,13 @@ Public Class TubeLayout
             End If
             Return datum
 
-        ElseIf (Not IsNothing(arrIindex) And ArrayObj IsNot Nothing) Then   ' Array
+        ElseIf (Not IsNothing(arrIndex) And ArrayObj IsNot Nothing) Then   ' Array
             Dim datum As ATVSTDrawings.TLGeoTableDatum = New ATVSTDrawings.TLGeoTableDatum
             datum.Description = mApp.ATVService.GetCaption(mApp.Name, ArrayObj.Name, mApp.ATVService.Language)
-            datum.DatumValue = ArrayObj.szValues(arrIindex)
+            datum.DatumValue = ArrayObj.szValues(arrIndex)
             Return datum
 
-        ElseIf (IsNothing(arrIindex) And ArrayObj IsNot Nothing) Then   ' Array
+        ElseIf (IsNothing(arrIndex) And ArrayObj IsNot Nothing) Then   ' Array
             aStr = ""
             i = ArrayObj.GetNonEmptySize
             For j As Short = 0 To i
@@ -873,26 +873,26 @@ Public Class TubeLayout
             If .TubeBundle.Shroud.Count > 0 Then
                 If .TubeBundle.Shroud(1).ShroudType.Value = ATVDB2Exchanger.ExchangerPackage.ShroudType.Single Then
                     If .TubeBundle.Shroud(1).internalDiameter.Value > 0.000001 Then '' PRB-3381, Internal diameter is very small, like 1e-16, bad for computation.
-                        If GetLastComboxBoxItemText() <> "Shroud" Then
+                        If GetLastComboBoxItemText() <> "Shroud" Then
                             cmbCategories.Items.Add("Shroud")
                         End If
                     Else
-                        If GetLastComboxBoxItemText() = "Shroud" Then
+                        If GetLastComboBoxItemText() = "Shroud" Then
                             cmbCategories.Items.RemoveAt(cmbCategories.Items.Count - 1)
                         End If
                     End If
 
                 ElseIf .TubeBundle.Shroud(1).CentrePosition.Count > 1 Then
-                    If GetLastComboxBoxItemText() <> "Shroud" Then
+                    If GetLastComboBoxItemText() <> "Shroud" Then
                         cmbCategories.Items.Add("Shroud")
                     End If
                 Else
-                    If GetLastComboxBoxItemText() = "Shroud" Then
+                    If GetLastComboBoxItemText() = "Shroud" Then
                         cmbCategories.Items.RemoveAt(cmbCategories.Items.Count - 1)
                     End If
                 End If
             Else
-                If GetLastComboxBoxItemText() = "Shroud" Then
+                If GetLastComboBoxItemText() = "Shroud" Then
                     cmbCategories.Items.RemoveAt(cmbCategories.Items.Count - 1)
                 End If
             End If
@@ -1471,7 +1471,7 @@ Public Class TubeLayout
         Dim vCategory As ATVSTDrawings.STDrawings.TubeLayoutCategory
         Dim vSelectRecordsList As List(Of Integer)
 
-        vCategory = Me.ConvertTubeLayoutCatagory(TubeLayoutDataEditor1.TubeLayoutCategory)
+        vCategory = Me.ConvertTubeLayoutCategory(TubeLayoutDataEditor1.TubeLayoutCategory)
         vSelectRecordsList = Me.TubeLayoutDataEditor1.SelectedRecords
         For Each vSelectedIndex As Integer In vSelectRecordsList
             objTLData.ComponentType(vCategory, vSelectedIndex).Highlight = True
@@ -1537,7 +1537,7 @@ Public Class TubeLayout
 
 #Region "troubleshoot"
 
-    Private Function ConvertTubeLayoutCatagory(Category As ATVTLEditor.TubeLayoutDataEditor.eCategories) As ATVSTDrawings.STDrawings.TubeLayoutCategory
+    Private Function ConvertTubeLayoutCategory(Category As ATVTLEditor.TubeLayoutDataEditor.eCategories) As ATVSTDrawings.STDrawings.TubeLayoutCategory
         Select Case Category
             Case ATVTLEditor.TubeLayoutDataEditor.eCategories.BundleLimits
                 Return ATVSTDrawings.STDrawings.TubeLayoutCategory.BundleLimits
@@ -1949,7 +1949,7 @@ Public Class TubeLayout
             Return item.ToString()
         End If
     End Function
-    Private Function GetLastComboxBoxItemText() As String
+    Private Function GetLastComboBoxItemText() As String
         Return GetComboBoxItemText(cmbCategories.Items.Count - 1)
     End Function
 
