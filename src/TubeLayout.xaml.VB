@@ -850,7 +850,7 @@ Public Class TubeLayout
         SetData()
 
         ' Create cursor
-        hCursorV = New System.Windows.Input.Cursor(CType(mApp.ATVService, ATVInterfacesVB.IATVService).GetPath() & "DAT\GRAPHICS\splitv.cur")
+        hCursorV = New System.Windows.Input.Cursor(mApp.ATVService.GetPath() & "DAT\GRAPHICS\splitv.cur")
         ' Add first page
         ' Specify MyCategory in call, and also use class level m_Editable variable
         TubeLayoutData(ATVSTDrawings.STDrawings.TubeLayoutCategory.Baffles, m_OldCategory)
@@ -919,7 +919,7 @@ Public Class TubeLayout
 
         'Added to update DWG if any changes happened before switch to another language in preference
         If Me.STDrawings1 IsNot Nothing Then
-            If (Me.STDrawings1.DisplayType = 3) Then
+            If (Me.STDrawings1.DisplayType = ATVSTDrawings.STDrawings.eSPDisplayType.Custom) Then
                 Me.ForceUpdate()
             End If
         End If
@@ -980,7 +980,7 @@ Public Class TubeLayout
     End Sub
 
     Private Sub mApp_RunStarted() Handles mApp.RunStarted
-        If (Me.STDrawings1.DisplayType = 3) Then
+        If (Me.STDrawings1.DisplayType = ATVSTDrawings.STDrawings.eSPDisplayType.Custom) Then
             Me.ForceUpdate()
         End If
     End Sub
